@@ -539,7 +539,7 @@ Partial Public Class Procedura_guidata
             T = s
             If cmbModbusParity.SelectedIndex = 0 Then
                 P = IO.Ports.Parity.None
-            ElseIf cmbModbusParity.SelectedIndex = 1 Then
+            ElseIf cmbModbusParity.SelectedIndex = 2 Then
                 P = IO.Ports.Parity.Even
             Else
                 P = IO.Ports.Parity.Odd

@@ -93,9 +93,6 @@ Partial Public Class Procedura_guidata
                 btnIndietro.Enabled = False
                 nuovaTab()
             End If
-            If mCom.Serial_isOpen Then
-                mCom.Serial_Close()
-            End If
             Dim VALI1() As Integer = {}
             Me.pBarReading.Value = 10
             VALI1 = New Integer(1) {}
