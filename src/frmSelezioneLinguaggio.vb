@@ -34,7 +34,7 @@ Public Class frmSelezioneLinguaggio
         MaximizeBox = False
         MinimizeBox = False
         ShowInTaskbar = False
-        StartPosition = FormStartPosition.CenterParent
+        StartPosition = FormStartPosition.CenterScreen
         ClientSize = New Size(240, 86)
     End Sub
 

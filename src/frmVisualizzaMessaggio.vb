@@ -10,6 +10,7 @@ Public Class frmVisualizzaMessaggio
         Dim txtMessaggio As New TextBox()
         txtMessaggio.Multiline = True
         txtMessaggio.ReadOnly = True
+        txtMessaggio.TabStop = False
         txtMessaggio.ScrollBars = ScrollBars.Vertical
         txtMessaggio.Text = testo
         txtMessaggio.SetBounds(12, 12, 396, 130)
