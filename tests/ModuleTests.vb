@@ -54,21 +54,7 @@ Public Class ModuleTests
         Using w As New Wizard()
             w.ConnectByHand()
             w.Click(w.Form.btnNuovaCfg)
-            w.Form.cmbOut1Tipo.SelectedIndex = 1
-            w.Form.numOut1fondoScala.Value = 20
-            w.Form.numOut1inizioScala.Value = 4
-            w.Form.numOut1fault.Value = 12
-            w.Form.cmbOut1fault.SelectedIndex = 1
-            w.Click(w.Form.btnAvanti)
-            w.Form.cmbOut2en.SelectedIndex = 0
-            w.Form.numOut2fault.Value = 5
-            w.Click(w.Form.btnAvanti)
-            w.Form.numOut3inizioScala.Value = -5
-            w.Click(w.Form.btnAvanti)
-            w.Form.cmbMBon.SelectedIndex = 1
-            w.Form.NumericUpDownModbusNewAddr.Value = 7
-            w.Form.ComboBoxNewBaud.SelectedIndex = 2
-            w.Click(w.Form.btnAvanti)
+            w.EnterConfiguration()
             w.Click(w.Form.Btn_InviaCfg)
             Assert.Equal("The configuration was sent to the module.", w.Messages.Last())
         End Using
@@ -80,19 +66,7 @@ Public Class ModuleTests
             w.Click(w.Form.btnLoadStrum)
             Assert.Equal("The configuration was read from the module.", w.Messages.Last())
             Assert.Same(w.Form.TabPage29, w.Page)
-            w.Click(w.Form.btnChangeCfg)
-            Assert.Equal(1, w.Form.cmbOut1Tipo.SelectedIndex)
-            Assert.Equal(4D, w.Form.numOut1inizioScala.Value)
-            Assert.Equal(20D, w.Form.numOut1fondoScala.Value)
-            Assert.Equal(12D, w.Form.numOut1fault.Value)
-            Assert.Equal(1, w.Form.cmbOut1fault.SelectedIndex)
-            w.Click(w.Form.btnAvanti)
-            Assert.Equal(0, w.Form.cmbOut2en.SelectedIndex)
-            Assert.Equal(5D, w.Form.numOut2fault.Value)
-            w.Click(w.Form.btnAvanti)
-            Assert.Equal(-5D, w.Form.numOut3inizioScala.Value)
-            Assert.Equal(7D, w.Form.NumericUpDownModbusNewAddr.Value)
-            Assert.Equal(2, w.Form.ComboBoxNewBaud.SelectedIndex)
+            w.CheckConfiguration()
         End Using
     End Sub
 

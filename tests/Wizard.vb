@@ -75,6 +75,51 @@ Friend Class Wizard
         Click(Form.btnOffline)
     End Sub
 
+    ''' <summary>
+    ''' From output 1's page: a configuration unlike the default on every page, then Next up to the
+    ''' summary page.
+    ''' </summary>
+    Public Sub EnterConfiguration()
+        Form.cmbOut1Tipo.SelectedIndex = 1
+        Form.numOut1fondoScala.Value = 20
+        Form.numOut1inizioScala.Value = 4
+        Form.numOut1fault.Value = 12
+        Form.cmbOut1fault.SelectedIndex = 1
+        Click(Form.btnAvanti)
+        Form.cmbOut2en.SelectedIndex = 0
+        Form.numOut2fault.Value = 5
+        Click(Form.btnAvanti)
+        Form.numOut3inizioScala.Value = -5
+        Click(Form.btnAvanti)
+        Form.cmbMBon.SelectedIndex = 1
+        Form.NumericUpDownModbusNewAddr.Value = 7
+        Form.ComboBoxNewBaud.SelectedIndex = 2
+        Click(Form.btnAvanti)
+    End Sub
+
+    ''' <summary>
+    ''' From the loaded configuration's page: Change, then the values of EnterConfiguration on the
+    ''' pages of the outputs and on the Modbus page.
+    ''' </summary>
+    Public Sub CheckConfiguration()
+        Click(Form.btnChangeCfg)
+        Assert.Same(Form.TabPage2, Page)
+        Assert.Equal(1, Form.cmbOut1Tipo.SelectedIndex)
+        Assert.Equal("mA", Form.lblOut1fault.Text)
+        Assert.Equal(4D, Form.numOut1inizioScala.Value)
+        Assert.Equal(20D, Form.numOut1fondoScala.Value)
+        Assert.Equal(12D, Form.numOut1fault.Value)
+        Assert.Equal(1, Form.cmbOut1fault.SelectedIndex)
+        Click(Form.btnAvanti)
+        Assert.Equal(0, Form.cmbOut2en.SelectedIndex)
+        Assert.Equal(5D, Form.numOut2fault.Value)
+        Click(Form.btnAvanti)
+        Assert.Equal(-5D, Form.numOut3inizioScala.Value)
+        Click(Form.btnAvanti)
+        Assert.Equal(7D, Form.NumericUpDownModbusNewAddr.Value)
+        Assert.Equal(2, Form.ComboBoxNewBaud.SelectedIndex)
+    End Sub
+
     Public Const Port As String = "/dev/ttyUSB0"
 
     ''' <summary>Next, Manual connection, the stand-in module's port, Next: the menu page, connected.</summary>

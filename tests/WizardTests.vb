@@ -72,20 +72,7 @@ Public Class WizardTests
             Using w As New Wizard()
                 w.GoOffline()
                 w.Click(w.Form.btnNuovaCfg)
-                w.Form.cmbOut1Tipo.SelectedIndex = 1
-                w.Form.numOut1fondoScala.Value = 20
-                w.Form.numOut1inizioScala.Value = 4
-                w.Form.numOut1fault.Value = 12.5D
-                w.Form.cmbOut1fault.SelectedIndex = 1
-                w.Click(w.Form.btnAvanti)
-                w.Form.cmbOut2en.SelectedIndex = 0
-                w.Click(w.Form.btnAvanti)
-                w.Form.numOut3inizioScala.Value = -5
-                w.Click(w.Form.btnAvanti)
-                w.Form.cmbMBon.SelectedIndex = 1
-                w.Form.NumericUpDownModbusNewAddr.Value = 7
-                w.Form.ComboBoxNewBaud.SelectedIndex = 2
-                w.Click(w.Form.btnAvanti)
+                w.EnterConfiguration()
                 w.FileName = file
                 w.Click(w.Form.btnSaveCfgFile)
                 w.WaitFor(Function() IO.File.Exists(file) AndAlso New IO.FileInfo(file).Length > 0)
@@ -97,21 +84,8 @@ Public Class WizardTests
                 w.FileName = file
                 w.Click(w.Form.btnLoadFile)
                 w.WaitFor(Function() w.Page Is w.Form.TabPage29)
-                w.Click(w.Form.btnChangeCfg)
-                Assert.Same(w.Form.TabPage2, w.Page)
-                Assert.Equal(1, w.Form.cmbOut1Tipo.SelectedIndex)
-                Assert.Equal("mA", w.Form.lblOut1fault.Text)
-                Assert.Equal(4D, w.Form.numOut1inizioScala.Value)
-                Assert.Equal(20D, w.Form.numOut1fondoScala.Value)
-                Assert.Equal(12.5D, w.Form.numOut1fault.Value)
-                Assert.Equal(1, w.Form.cmbOut1fault.SelectedIndex)
-                w.Click(w.Form.btnAvanti)
-                Assert.Equal(0, w.Form.cmbOut2en.SelectedIndex)
-                w.Click(w.Form.btnAvanti)
-                Assert.Equal(-5D, w.Form.numOut3inizioScala.Value)
+                w.CheckConfiguration()
                 Assert.Equal(1, w.Form.cmbMBon.SelectedIndex)
-                Assert.Equal(7D, w.Form.NumericUpDownModbusNewAddr.Value)
-                Assert.Equal(2, w.Form.ComboBoxNewBaud.SelectedIndex)
                 Assert.Empty(w.Messages)
             End Using
         Finally
