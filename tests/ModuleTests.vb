@@ -72,7 +72,7 @@ Public Class ModuleTests
 
     <Fact>
     Public Sub ReadFromTheModule_WithParityOdd_OpensThePortWithOdd()
-        Wizard.StandIn("start 17=1 18=4")
+        Wizard.StandIn("start")
         Using w As New Wizard()
             w.ConnectByHand()
             w.Form.cmbModbusParity.SelectedIndex = 1

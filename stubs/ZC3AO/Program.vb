@@ -30,6 +30,9 @@ Module Program
         Dim parity As Parity = Parity.None
         registers(0) = Identity
         registers(1) = Firmware
+        ' Registers 17-18 hold the module's own address and baud index, unless an argument sets them.
+        registers(17) = -1
+        registers(18) = -1
         For Each arg As String In args.Skip(1)
             Dim kv() As String = arg.Split("="c)
             Dim number As Integer
@@ -52,6 +55,8 @@ Module Program
                 Return 2
             End Try
         Next
+        If registers(17) < 0 Then registers(17) = address
+        If registers(18) < 0 Then registers(18) = Array.IndexOf({2400, 4800, 9600, 19200, 38400, 57600, 115200}, baud) And &HFFFF
 
         Dim port As New SerialPort(args(0), baud, parity, 8, StopBits.One)
         Try
