@@ -22,14 +22,14 @@ Public Class frmSelezioneLinguaggio
         btnOk.SetBounds(72, 48, 75, 26)
         AddHandler btnOk.Click, AddressOf btnOk_Click
         Dim btnAnnulla As New Button()
-        btnAnnulla.Text = "Cancel"
+        btnAnnulla.Text = My.Resources.Annulla
         btnAnnulla.DialogResult = System.Windows.Forms.DialogResult.Cancel
         btnAnnulla.SetBounds(153, 48, 75, 26)
         Controls.AddRange(New Control() {cmbLingua, btnOk, btnAnnulla})
         AcceptButton = btnOk
         CancelButton = btnAnnulla
 
-        Text = "Language"
+        Text = My.Resources.Lingua
         FormBorderStyle = System.Windows.Forms.FormBorderStyle.FixedDialog
         MaximizeBox = False
         MinimizeBox = False

@@ -25,7 +25,7 @@ Public Class frmVisualizzaMessaggio
 
         If tipo = 2 Then
             Dim btnAnnulla As New Button()
-            btnAnnulla.Text = "Cancel"
+            btnAnnulla.Text = My.Resources.Annulla
             btnAnnulla.DialogResult = System.Windows.Forms.DialogResult.Cancel
             btnAnnulla.SetBounds(252, 152, 75, 26)
             Controls.Add(btnAnnulla)

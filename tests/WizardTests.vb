@@ -107,8 +107,13 @@ Public Class WizardTests
             Using w As New Wizard()
                 Assert.Equal("it-IT", Threading.Thread.CurrentThread.CurrentCulture.Name)
                 Assert.Equal(",", Threading.Thread.CurrentThread.CurrentCulture.NumberFormat.NumberDecimalSeparator)
+                Assert.Equal("Benvenuto in Easy ZC-3AO", w.Form.Label123.Text)
                 w.Language = 0
                 w.Click(w.Form.LinguaToolStripMenuItem1)
+                Assert.Equal({"La lingua scelta sarà usata dal prossimo avvio del programma."}, w.Messages)
+            End Using
+            Using w As New Wizard()
+                Assert.Equal("Welcome to Easy ZC-3AO", w.Form.Label123.Text)
             End Using
         Finally
             Threading.Thread.CurrentThread.CurrentUICulture = ui

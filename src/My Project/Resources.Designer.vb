@@ -32,6 +32,12 @@ Namespace My.Resources
             End Get
         End Property
 
+        Friend ReadOnly Property Annulla() As String
+            Get
+                Return ResourceManager.GetString("Annulla", resourceCulture)
+            End Get
+        End Property
+
         Friend ReadOnly Property CambioParModbus() As String
             Get
                 Return ResourceManager.GetString("CambioParModbus", resourceCulture)
@@ -77,6 +83,12 @@ Namespace My.Resources
         Friend ReadOnly Property HelpFile() As String
             Get
                 Return ResourceManager.GetString("HelpFile", resourceCulture)
+            End Get
+        End Property
+
+        Friend ReadOnly Property Lingua() As String
+            Get
+                Return ResourceManager.GetString("Lingua", resourceCulture)
             End Get
         End Property
 
