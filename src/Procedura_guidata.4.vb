@@ -773,15 +773,12 @@ Partial Public Class Procedura_guidata
             Me.numOut3inizioScala.Minimum = -10.5D
             Me.numOut3inizioScala.Maximum = 10.5D
             adattaValore(Me.numOut3inizioScala, out3VinizioScala)
-            Me.numOut3inizioScala.Value = CDec(out3VinizioScala)
             Me.numOut3fondoScala.Minimum = -10.5D
             Me.numOut3fondoScala.Maximum = 10.5D
             adattaValore(Me.numOut3fondoScala, out3VfineScala)
-            Me.numOut3fondoScala.Value = CDec(out3VfineScala)
             Me.numOut3fault.Minimum = -10.5D
             Me.numOut3fault.Maximum = 10.5D
             adattaValore(Me.numOut3fault, out3Vfault)
-            Me.numOut3fault.Value = CDec(out3Vfault)
         Else
             Me.lblOut3inizioScala.Text = "mA"
             Me.lblOut3fondoScala.Text = "mA"

@@ -54,6 +54,11 @@ Public Class WizardTests
             w.Click(w.Form.btnAvanti)
             Assert.Same(w.Form.TabPage4, w.Page)
             Assert.Equal(10D, w.Form.numOut3fondoScala.Value)
+            ' 20 mA is above the voltage range: back to voltage it is held at 10.5 V.
+            w.Form.cmbOut3tipo.SelectedIndex = 1
+            w.Form.numOut3fondoScala.Value = 20
+            w.Form.cmbOut3tipo.SelectedIndex = 0
+            Assert.Equal(10.5D, w.Form.numOut3fondoScala.Value)
             w.Click(w.Form.btnAvanti)
             Assert.Same(w.Form.TabPage7, w.Page)
             Assert.Equal(0, w.Form.cmbMBon.SelectedIndex)
