@@ -312,10 +312,11 @@ Partial Public Class Procedura_guidata
     Private Sub checkVersione()
         Dim vers As Version = Nothing
         Dim url As String = ""
+        Dim reader As XmlTextReader = Nothing
 
         Try
             Dim updateUrl As String = clsINI.INI_LEGGI(inifile, sezGenerale, keyUpdate, "")
-            Dim reader As New XmlTextReader(updateUrl)
+            reader = New XmlTextReader(updateUrl)
             ' With no resolver, the reader does not fetch external DTDs or entities that the
             ' update document refers to.
             reader.XmlResolver = Nothing
@@ -356,6 +357,8 @@ Partial Public Class Procedura_guidata
             End If
         Catch ex As Exception
             visualizzaMsgErrore(My.Resources.Aggiornamento, ex)
+        Finally
+            If reader IsNot Nothing Then reader.Close()
         End Try
     End Sub
 
