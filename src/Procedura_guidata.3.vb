@@ -654,7 +654,10 @@ Partial Public Class Procedura_guidata
             End If
             pBar1.Value = &H2C
             RitardoBloccante()
-            mRtu.Write_Single_Register(200, 7171)
+            If mRtu.Write_Single_Register(200, 7171).Length = 0 Then
+                rcvModbusError(Nothing)
+                Return False
+            End If
             pBar1.Value = &H30
             RitardoBloccante()
 
