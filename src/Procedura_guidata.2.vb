@@ -26,12 +26,14 @@ Partial Public Class Procedura_guidata
         Else
             rr = False
         End If
+        form.Dispose()
         Return rr
 
     End Function
     Public Sub visualizzaMsg(s As String)
         Dim form As New frmVisualizzaMessaggio(1, s, Me.Location, Me.Size)
         form.ShowDialog()
+        form.Dispose()
     End Sub
     ''' <summary>
     ''' The message is shown first, then the full exception text in a second dialog when ex is
@@ -40,9 +42,11 @@ Partial Public Class Procedura_guidata
     Public Sub visualizzaMsgErrore(s As String, ex As Exception)
         Dim form As New frmVisualizzaMessaggio(1, s, Me.Location, Me.Size)
         form.ShowDialog()
+        form.Dispose()
         If ex IsNot Nothing Then
             Dim form2 As New frmVisualizzaMessaggio(1, ex.ToString(), Me.Location, Me.Size)
             form2.ShowDialog()
+            form2.Dispose()
         End If
 
     End Sub
