@@ -259,9 +259,10 @@ Partial Public Class Procedura_guidata
             cmbModbusCom.Items.AddRange(com)
             cmbModbusCom.SelectedIndex = 0
             For k As Integer = 0 To com.Length - 1
-                If checkConnected(com(k), 2400, 0, 1) Then
-                    txtStato.Text = My.Resources.StNonConnesso
-                    Return 0
+                If checkConnected(com(k), 2400, 0, 1) AndAlso check_fw_rel(com(k), 2400, 0, 1) Then
+                    cmbModbusCom.SelectedIndex = k
+                    showStatoConnesso()
+                    Return 1
                 End If
             Next
         End If
