@@ -1,3 +1,6 @@
+Option Explicit On
+Imports Modbus
+Imports System.IO.Ports
 Imports Controlli
 
 Partial Public Class Procedura_guidata
