@@ -1,7 +1,6 @@
 Option Explicit On
 Imports Modbus
 Imports System.IO.Ports
-Imports Controlli
 
 Partial Public Class Procedura_guidata
     Inherits System.Windows.Forms.Form

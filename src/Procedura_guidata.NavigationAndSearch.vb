@@ -1,5 +1,4 @@
 Imports System.Runtime.InteropServices ' contiene dllimport
-Imports EasyZC3AO.ClsSTRUTTURE
 Partial Public Class Procedura_guidata
     Inherits System.Windows.Forms.Form
 

@@ -1,5 +1,4 @@
 Imports System.Threading
-Imports Controlli
 Imports System.Xml
 
 Partial Public Class Procedura_guidata

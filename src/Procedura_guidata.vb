@@ -1,5 +1,4 @@
 Imports System.Threading
-Imports Controlli
 Imports System.IO
 
 <Global.Microsoft.VisualBasic.CompilerServices.DesignerGenerated()> _
