@@ -261,12 +261,12 @@ Partial Public Class Procedura_guidata
                 If checkConnected(com(k), 2400, 0, 1) AndAlso check_fw_rel(com(k), 2400, 0, 1) Then
                     cmbModbusCom.SelectedIndex = k
                     showStatoConnesso()
-                    Return 1
+                    Return True
                 End If
             Next
         End If
         txtStato.Text = My.Resources.StNonConnesso
-        Return 0
+        Return False
     End Function
 
     Private Sub btnRicercaAut_Click(sender As System.Object, e As System.EventArgs) Handles btnRicercaAut.Click
@@ -364,18 +364,18 @@ Partial Public Class Procedura_guidata
                 ' its high byte is 30, e.g. 7685 (0x1E05) \ 256 = 30.
                 If (((reply1(0) \ 256) = 30) Or (reply1(0) = 30)) Then
                     'accetta messaggio di connessione     
-                    Return 1
+                    Return True
                 End If
             End If
             ' On no match the port is closed so the next probe can open the same or another port.
             mCom.Serial_Close()
-            Return 0
+            Return False
 
         Catch ex As Exception
             If mCom.Serial_isOpen Then
                 mCom.Serial_Close()
             End If
-            Return 0
+            Return False
         End Try
     End Function
 
@@ -409,14 +409,14 @@ Partial Public Class Procedura_guidata
                 fw = reply1(0)
             End If
             mCom.Serial_Close()
-            Return 1
+            Return True
 
 
         Catch ex As Exception
             If mCom.Serial_isOpen Then
                 mCom.Serial_Close()
             End If
-            Return 0
+            Return False
         End Try
     End Function
 
