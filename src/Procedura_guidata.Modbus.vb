@@ -98,7 +98,6 @@ Partial Public Class Procedura_guidata
             mRtu.Timeout = 3000
 
             Dim writedata(-1)  As Integer
-            Dim writedataC(-1) As Byte
 
             ' ReDim(2) makes three elements, but the count of 2 below sends only the first two.
             ReDim writedata(2)
@@ -555,8 +554,6 @@ Partial Public Class Procedura_guidata
             Dim reply(-1) As Integer
             pBar2.Value = 4
 
-            ReDim reply(2)
-
             reply = mRtu.Read_Holding_Registers(17, 2)
 
             If reply.Length = 0 Then
@@ -572,8 +569,6 @@ Partial Public Class Procedura_guidata
             pBar2.Value = 8
 
 
-            ReDim reply(6)
-
             reply = mRtu.Read_Holding_Registers(9, 6)
 
             If reply.Length = 0 Then
@@ -588,10 +583,6 @@ Partial Public Class Procedura_guidata
             out1VfineScala = UnsignedShort_To_Int32(reply(3)) / 1000
             out2VfineScala = UnsignedShort_To_Int32(reply(4)) / 1000
             out3VfineScala = UnsignedShort_To_Int32(reply(5)) / 1000
-
-
-            Dim writedata(-1) As Byte
-
 
 
             pBar2.Value = &H10
@@ -612,7 +603,6 @@ Partial Public Class Procedura_guidata
             RitardoBloccante()
 
 
-            ReDim reply(0)
             reply = mRtu.Read_Holding_Registers(202, 4)
             If reply.Length = 0 Then
                 rcvModbusError(Nothing)
@@ -640,7 +630,6 @@ Partial Public Class Procedura_guidata
             RitardoBloccante()
 
 
-            ReDim reply(0)
             reply = mRtu.Read_Holding_Registers(202, 4)
             If reply.Length = 0 Then
                 rcvModbusError(Nothing)
@@ -663,7 +652,6 @@ Partial Public Class Procedura_guidata
             pBar1.Value = &H30
             RitardoBloccante()
 
-            ReDim reply(0)
             ' Only reply(0) is used, so one register is enough here.
             reply = mRtu.Read_Holding_Registers(202, 1)
             If reply.Length = 0 Then
@@ -674,8 +662,6 @@ Partial Public Class Procedura_guidata
             out3Vfault = out3VinizioScala + ((vI * (out3VfineScala - out3VinizioScala)) / 10000)
 
             pBar2.Value = &H34
-
-            ReDim reply(6)
 
             reply = mRtu.Read_Holding_Registers(307, 3)
             If reply.Length = 0 Then
@@ -688,8 +674,6 @@ Partial Public Class Procedura_guidata
             cmbOut3en.SelectedIndex = reply(2)
             pBar2.Value = &H38
 
-
-            ReDim reply(6)
 
             reply = mRtu.Read_Holding_Registers(310, 3)
             If reply.Length = 0 Then
@@ -717,8 +701,6 @@ Partial Public Class Procedura_guidata
             pBar1.Value = &H44
             RitardoBloccante()
 
-            ReDim reply(0)
-
             reply = mRtu.Read_Holding_Registers(202, 4)
 
             If reply.Length = 0 Then
@@ -745,8 +727,6 @@ Partial Public Class Procedura_guidata
             RitardoBloccante()
 
 
-            ReDim reply(0)
-
             reply = mRtu.Read_Holding_Registers(202, 4)
 
             If reply.Length = 0 Then
@@ -772,8 +752,6 @@ Partial Public Class Procedura_guidata
             pBar1.Value = &H5C
             RitardoBloccante()
 
-
-            ReDim reply(0)
 
             reply = mRtu.Read_Holding_Registers(202, 4)
 

@@ -246,9 +246,7 @@ Partial Public Class Procedura_guidata
     End Sub
 
     Private Function ricercaOffline() As Boolean
-        Dim com As String() = {}
-
-        com = mCom.Get_Serial()
+        Dim com As String() = mCom.Get_Serial()
 
         Array.Sort(com)
         Array.Reverse(com)
@@ -356,9 +354,7 @@ Partial Public Class Procedura_guidata
             mRtu.nRetry = 1
             mRtu.Timeout = 300
             mRtu.Address = addr
-            Dim reply1() As Integer = {}
-
-            reply1 = mRtu.Read_Holding_Registers(0, 1)
+            Dim reply1() As Integer = mRtu.Read_Holding_Registers(0, 1)
             If (reply1.Length = 1) Then
                 ' Register 0 identifies the module: it is accepted when the whole value is 30 or
                 ' its high byte is 30, e.g. 7685 (0x1E05) \ 256 = 30.
@@ -400,11 +396,9 @@ Partial Public Class Procedura_guidata
             mRtu.nRetry = 3 'gestione dello scambio dati
             mRtu.Timeout = 800
             mRtu.Address = addr
-            Dim reply1() As Integer = {}
-
             ' Register 1 holds the firmware release. Only an exception counts as failure: a reply
             ' of another length leaves fw as it was and still returns True.
-            reply1 = mRtu.Read_Holding_Registers(1, 1)
+            Dim reply1() As Integer = mRtu.Read_Holding_Registers(1, 1)
             If (reply1.Length = 1) Then
                 fw = reply1(0)
             End If
@@ -720,7 +714,7 @@ Partial Public Class Procedura_guidata
 
     Private Sub loadCfgDefFromFile()
         Try
-            loadCfgFromFile((default_ini))
+            loadCfgFromFile(default_ini)
         Catch ex As Exception
             visualizzaMsgErrore(My.Resources.ErrLoadFileDef, ex)
             enabledd = True

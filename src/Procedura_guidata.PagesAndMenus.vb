@@ -92,9 +92,8 @@ Partial Public Class Procedura_guidata
                 btnIndietro.Enabled = False
                 nuovaTab()
             End If
-            Dim VALI1() As Integer = {}
+            Dim VALI1() As Integer
             Me.pBarReading.Value = 10
-            VALI1 = New Integer(1) {}
             VALI1 = mRtu.Read_Holding_Registers(2, 1)
             ' Status register 2 is read as bit flags: bits 15, 14 and 13 (32768, 16384, 8192) each
             ' lock the test controls of outputs 1, 2 and 3.
@@ -143,10 +142,9 @@ Partial Public Class Procedura_guidata
                 pbErrInt.BackgroundImage = My.Resources.led_spento
             End If
             Me.pBarReading.Value = 25
-            Dim retCorr() As Integer = New Integer(2) {}
             ' Registers 310 to 312 hold one type flag per output: any nonzero value means current
             ' (mA), zero means voltage (V).
-            retCorr = mRtu.Read_Holding_Registers(310, 3)
+            Dim retCorr() As Integer = mRtu.Read_Holding_Registers(310, 3)
             If retCorr(0) <> 0 Then
                 lblTestOut1.Text = "mA"
             Else
@@ -164,7 +162,6 @@ Partial Public Class Procedura_guidata
             End If
             Me.pBarReading.Value = 50
             Dim out As Double
-            VALI1 = New Integer(1) {}
             ' Registers 9 to 14 are the three begin scales followed by the three full scales, in
             ' thousandths. For example, 4000 is shown as 4.000 and 10500 as 10.500, with the
             ' decimal separator of the culture chosen in the constructor.
@@ -183,7 +180,6 @@ Partial Public Class Procedura_guidata
             txtTestOut3fondoScala.Text = String.Format("{0:f3}", out)
 
             Me.pBarReading.Value = 75
-            Dim vett1() As Byte = {}
             VALI1 = New Integer(2) {}
             ' The test values go out as unsigned 16-bit words, so a negative setting such as -1 is
             ' sent as 65535.
