@@ -8,11 +8,11 @@ Partial Public Class Procedura_guidata
 
     ''' <summary>
     ''' Scale and fault values go into fields, not controls, and reach the device only through
-    ''' sendModbus. enabledd stays False while the controls are filled and turns True only at the
-    ''' end, so an exception partway through leaves it False.
+    ''' sendModbus. handlersEnabled stays False while the controls are filled and turns True only at
+    ''' the end, so an exception partway through leaves it False.
     ''' </summary>
     Private Sub loadCfgFromFile(ByRef f As String)
-        enabledd = False
+        handlersEnabled = False
 
         decodeCmb(cmbMBon, clsINI.INI_LEGGI(f, sezMain, keyModConfiguration, ""))
         NumericUpDownModbusNewAddr.Value = clsINI.INI_LEGGI(f, sezMain, keyModAddr, "")
@@ -39,7 +39,7 @@ Partial Public Class Procedura_guidata
         out3VinizioScala = clsINI.INI_LEGGI(f, sezMain, KeyOut3inizioScala, "")
         out3VfineScala = clsINI.INI_LEGGI(f, sezMain, KeyOut3fineScala, "")
         out3Vfault = clsINI.INI_LEGGI(f, sezMain, KeyOut3faultValue, "")
-        enabledd = True
+        handlersEnabled = True
     End Sub
 
 
@@ -681,7 +681,7 @@ Partial Public Class Procedura_guidata
                 Return False
             End If
 
-            saveOutPuts(reply)
+            setOutputRanges(reply)
 
             cmbOut1Tipo.SelectedIndex = reply(0)
             cmbOut2tipo.SelectedIndex = reply(1)

@@ -19,14 +19,14 @@ Partial Public Class Procedura_guidata
     Public Function visualizzaConfermaMsg(s As String) As Boolean
         Dim form As New frmVisualizzaMessaggio(2, s, Me.Location, Me.Size)
         ' True only when the dialog closes with OK.
-        Dim rr As Boolean
+        Dim confermato As Boolean
         If (form.ShowDialog() = System.Windows.Forms.DialogResult.OK) Then
-            rr = True
+            confermato = True
         Else
-            rr = False
+            confermato = False
         End If
         form.Dispose()
-        Return rr
+        Return confermato
 
     End Function
     Public Sub visualizzaMsg(s As String)
@@ -717,7 +717,7 @@ Partial Public Class Procedura_guidata
             loadCfgFromFile(default_ini)
         Catch ex As Exception
             visualizzaMsgErrore(My.Resources.ErrLoadFileDef, ex)
-            enabledd = True
+            handlersEnabled = True
         End Try
     End Sub
 End Class

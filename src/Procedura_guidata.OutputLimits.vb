@@ -78,7 +78,7 @@ Partial Public Class Procedura_guidata
 
     Private Sub numOut1inizioScala_ValueChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles numOut1inizioScala.ValueChanged
 
-        If enabledd = True Then
+        If handlersEnabled = True Then
 
             checkOut1Limit()
 
@@ -88,7 +88,7 @@ Partial Public Class Procedura_guidata
 
 
     Private Sub numOut1fondoScala_ValueChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles numOut1fondoScala.ValueChanged
-        If enabledd = True Then
+        If handlersEnabled = True Then
 
             checkOut1Limit()
 
@@ -98,7 +98,7 @@ Partial Public Class Procedura_guidata
 
 
     Private Sub cmbOut2tipo_SelectedIndexChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles cmbOut2tipo.SelectedIndexChanged
-        If enabledd = True Then
+        If handlersEnabled = True Then
             changeOut2Tipo()
             setStato4()
 
@@ -110,7 +110,7 @@ Partial Public Class Procedura_guidata
     ''' One handler serves both the start and the end control of output 2.
     ''' </summary>
     Private Sub numOut2inizioScala_ValueChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles numOut2inizioScala.ValueChanged, numOut2fondoScala.ValueChanged
-        If enabledd Then
+        If handlersEnabled Then
 
             checkOut2Limit()
 
@@ -119,7 +119,7 @@ Partial Public Class Procedura_guidata
     End Sub
 
     Private Sub cmbOut3tipo_SelectedIndexChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles cmbOut3tipo.SelectedIndexChanged
-        If enabledd = True Then
+        If handlersEnabled = True Then
             changeOut3Tipo()
             setStato5()
 
@@ -134,7 +134,7 @@ Partial Public Class Procedura_guidata
     ''' </summary>
     Private Sub numOut3inizioScala_ValueChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles numOut3inizioScala.ValueChanged, numOut3fondoScala.ValueChanged
 
-        If enabledd Then
+        If handlersEnabled Then
 
             checkOut3Limit()
 
@@ -143,21 +143,21 @@ Partial Public Class Procedura_guidata
     End Sub
 
     Private Sub numOut1fault_ValueChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles numOut1fault.ValueChanged
-        If enabledd = True Then
+        If handlersEnabled = True Then
             out1Vfault = CDbl(numOut1fault.Value)
 
         End If
     End Sub
 
     Private Sub numOut2fault_ValueChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles numOut2fault.ValueChanged
-        If enabledd = True Then
+        If handlersEnabled = True Then
             out2Vfault = CDbl(numOut2fault.Value)
 
         End If
     End Sub
 
     Private Sub numOut3fault_ValueChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles numOut3fault.ValueChanged
-        If enabledd = True Then
+        If handlersEnabled = True Then
             out3Vfault = CDbl(numOut3fault.Value)
 
         End If
@@ -209,10 +209,10 @@ Partial Public Class Procedura_guidata
     ''' For each of the three outputs, 0 selects the ±10.5 range and any other value selects 0..21.
     ''' With fewer than three elements nothing changes.
     ''' </summary>
-    Private Sub saveOutPuts(ByVal values As Integer())
+    Private Sub setOutputRanges(ByVal values As Integer())
         ' Setting Minimum or Maximum can clamp Value and raise ValueChanged, so the handlers are
         ' muted until the end.
-        enabledd = False
+        handlersEnabled = False
 
 
         If values.Length > 2 Then
@@ -287,7 +287,7 @@ Partial Public Class Procedura_guidata
         End If
 
         ' Handlers are enabled again only after all three outputs are consistent.
-        enabledd = True
+        handlersEnabled = True
 
     End Sub
 

@@ -281,7 +281,7 @@ Partial Public Class Procedura_guidata
     End Sub
 
 
-    Private Sub Button2_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles ButtonHome.Click
+    Private Sub ButtonHome_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles ButtonHome.Click
         ' All three timers stop first, so no serial polling or port refresh keeps running once the
         ' wizard is back at the first step.
         Timer4.Stop()
@@ -542,13 +542,13 @@ Partial Public Class Procedura_guidata
 
     End Sub
 
-    Dim enabledd As Boolean = True
+    Dim handlersEnabled As Boolean = True
     ''' <summary>
-    ''' Changing cmbMBon while enabledd is False (inside setStato3 to setStato5) leaves the protocol
-    ''' group unchanged.
+    ''' Changing cmbMBon while handlersEnabled is False (inside setStato3 to setStato5) leaves the
+    ''' protocol group unchanged.
     ''' </summary>
     Private Sub cmbMBon_SelectedIndexChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles cmbMBon.SelectedIndexChanged
-        If enabledd Then
+        If handlersEnabled Then
             out1Vfault = CDbl(numOut1fault.Value)
 
             ' Index 0 disables the protocol group; every other index enables it.
@@ -621,8 +621,8 @@ Partial Public Class Procedura_guidata
         Return retVal
     End Function
 
-    Private Sub ComboBoxTipo1_SelectedIndexChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles cmbOut1Tipo.SelectedIndexChanged
-        If enabledd Then
+    Private Sub cmbOut1Tipo_SelectedIndexChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles cmbOut1Tipo.SelectedIndexChanged
+        If handlersEnabled Then
             ' The current values are captured before setStato3 changes the limits, so the numbers
             ' typed under the old type are kept in the out1 fields.
             out1Vfault = CDbl(numOut1fault.Value)
@@ -647,7 +647,7 @@ Partial Public Class Procedura_guidata
 
     End Sub
 
-    Private Sub ComboBoxComportamentoGuasto1_SelectedIndexChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles cmbOut1fault.SelectedIndexChanged
+    Private Sub cmbOut1fault_SelectedIndexChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles cmbOut1fault.SelectedIndexChanged
 
     End Sub
 
@@ -676,10 +676,10 @@ Partial Public Class Procedura_guidata
 
 
     Private Sub setStato3()
-        ' enabledd stays False while ranges and values are rewritten. Changing Minimum and Maximum
-        ' can clamp and change a NumericUpDown value, and without this flag the guarded handlers
-        ' would overwrite the saved out1 values with those intermediate numbers.
-        enabledd = False
+        ' handlersEnabled stays False while ranges and values are rewritten. Changing Minimum and
+        ' Maximum can clamp and change a NumericUpDown value, and without this flag the guarded
+        ' handlers would overwrite the saved out1 values with those intermediate numbers.
+        handlersEnabled = False
 
         If cmbOut1Tipo.SelectedIndex = 0 Then
             lblOut1inizioScala.Text = "V"
@@ -717,12 +717,12 @@ Partial Public Class Procedura_guidata
 
         ' The flag must be restored on every path, or the cmbOut1Tipo and cmbMBon handlers stay
         ' silent for the rest of the session.
-        enabledd = True
+        handlersEnabled = True
 
     End Sub
 
     Private Sub setStato4()
-        enabledd = False
+        handlersEnabled = False
 
         If Me.cmbOut2tipo.SelectedIndex = 0 Then
             lblOut2inizioScala.Text = "V"
@@ -756,11 +756,11 @@ Partial Public Class Procedura_guidata
 
         End If
 
-        enabledd = True
+        handlersEnabled = True
     End Sub
 
     Private Sub setStato5()
-        enabledd = False
+        handlersEnabled = False
 
         If Me.cmbOut3tipo.SelectedIndex = 0 Then
             lblOut3inizioScala.Text = "V"
@@ -794,7 +794,7 @@ Partial Public Class Procedura_guidata
 
         End If
 
-        enabledd = True
+        handlersEnabled = True
     End Sub
 
     Private out1VinizioScala As Double = 0
