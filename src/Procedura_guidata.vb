@@ -6,23 +6,11 @@ Partial Public Class Procedura_guidata
     Inherits System.Windows.Forms.Form
 
     Private cult As String
-    ''' <summary>
-    ''' A class-level Dim declares a Private field, the same as the Private ones next to it. mode
-    ''' starts at 0 and stato starts at 0.
-    ''' </summary>
     Dim mode As Integer
     Dim flag_test_configurazione As Boolean
 
-    ''' <summary>
-    ''' This is the only Public field here, so code outside the form can set it. It is Nothing until
-    ''' assigned.
-    ''' </summary>
     Public inifile As String
 
-    ''' <summary>
-    ''' Nothing until it is filled. ricautIndCom is a separate integer, so nothing stops it from
-    ''' pointing past the end of this array.
-    ''' </summary>
     Dim ricautComs() As String
     Dim ricautIndCom As Integer
     Dim ricautBaud As Integer
@@ -36,9 +24,6 @@ Partial Public Class Procedura_guidata
 
     'variabili per la sezione ricerca device sul bus
 
-    ''' <summary>
-    ''' fw starts at 0.
-    ''' </summary>
     Dim fw As Integer
 
     'Required by the Windows Form Designer
